@@ -1,0 +1,77 @@
+using Net.Pkcs11Interop.Common;
+using Net.Pkcs11Interop.HighLevelAPI;
+using System;
+using CAdESSigner;
+using System.Collections.Generic;
+
+namespace WebApplication1.Cms
+{
+    public class TokenHandle
+    {
+
+        /// <summary>
+        /// Connect token to sign
+        /// </summary>
+        /// <param name="libraryPath"></param>
+        /// <param name="pin"></param>
+        /// <returns></returns>
+        public static JsonSigner LoadToken(string libraryPath, string pin)
+        {
+            if (String.IsNullOrEmpty(libraryPath)) throw new ArgumentNullException("libraryPath");
+            if (pin == null) throw new ArgumentNullException("pin");
+            Pkcs11 pkcs11 = null;
+            try
+            {
+                pkcs11 = new Pkcs11(libraryPath, AppType.MultiThreaded);
+                List<Slot> slots = pkcs11.GetSlotList(SlotsType.WithOrWithoutTokenPresent);
+                foreach (Slot slot in slots)
+                {
+                    SlotInfo slotInfo = slot.GetSlotInfo();
+                    if (slotInfo.SlotFlags.TokenPresent)
+                    {
+
+                        Session session = null;
+                        try
+                        {
+                            session = slot.OpenSession(SessionType.ReadOnly);
+                            // try to login to check valid pin
+
+                            if (String.IsNullOrEmpty(pin))
+                            {
+                                if (session != null)
+                                {
+                                    session.Dispose();
+                                    session = null;
+                                }
+
+                                continue;
+                            }
+                            session.Login(CKU.CKU_USER, pin);
+                            return new JsonSigner(slot, session);
+
+                        }
+                        catch (Exception e)
+                        {
+                            Console.WriteLine(e);
+                            if (session != null)
+                            {
+                                session.Dispose();
+                                session = null;
+                            }
+                        }
+                    }
+                }
+            }
+            catch (Exception e)
+            {
+                Console.WriteLine(e);
+                if (pkcs11 != null)
+                {
+                    pkcs11.Dispose();
+                    pkcs11 = null;
+                }
+            }
+            return null;
+        }
+    }
+}
