@@ -29,12 +29,12 @@ namespace CAdESSigner
         /// <summary>
         /// slot
         /// </summary>
-        private Slot _slot = null;
+        private ISlot _slot = null;
 
         /// <summary>
         ///pkcs11 session
         /// </summary>
-        private Session _session = null;
+        private ISession _session = null;
 
 
         #region Pkcs11
@@ -44,7 +44,7 @@ namespace CAdESSigner
         /// </summary>
         /// <param name="slot">The slot.</param>
         /// <param name="session">The session.</param>
-        public JsonSigner(Slot slot, Session session)
+        public JsonSigner(ISlot slot, ISession session)
         {
 
             _slot = slot;
@@ -64,18 +64,18 @@ namespace CAdESSigner
         {
             if (_disposed) throw new ObjectDisposedException(GetType().FullName);
 
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objectAttributes = new List<ObjectAttribute>();
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objectAttributes = new List<IObjectAttribute>();
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
-                List<ObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
+                List<IObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
 
-                ObjectAttribute attr = session.GetAttributeValue(foundObjects[0], (new List<CKA>(new CKA[] {
+                IObjectAttribute attr = session.GetAttributeValue(foundObjects[0], (new List<CKA>(new CKA[] {
                     CKA.CKA_ID,
                     CKA.CKA_VALUE
-                         })))[0];
+                         })))[1];
 
                 byte[] x509byte = attr.GetValueAsByteArray();
 
@@ -86,24 +86,24 @@ namespace CAdESSigner
 
         }
 
-        public ObjectHandle GetPrivateKey(string certThumbprint)
+        public IObjectHandle GetPrivateKey(string certThumbprint)
         {
             if (_disposed) throw new ObjectDisposedException(GetType().FullName);
 
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objectAttributes = new List<ObjectAttribute>();
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objectAttributes = new List<IObjectAttribute>();
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
-                List<ObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
+                List<IObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
 
-                foreach (ObjectHandle obj in foundObjects)
+                foreach (IObjectHandle obj in foundObjects)
                 {
-                    ObjectAttribute attr = session.GetAttributeValue(obj, (new List<CKA>(new CKA[] {
+                    IObjectAttribute attr = session.GetAttributeValue(obj, (new List<CKA>(new CKA[] {
                     CKA.CKA_ID,
                     CKA.CKA_VALUE
-                         })))[0];
+                         })))[1];
 
                     byte[] x509byte = attr.GetValueAsByteArray();
 
@@ -115,12 +115,12 @@ namespace CAdESSigner
                         attributes.Add(CKA.CKA_ID);
                         attributes.Add(CKA.CKA_VALUE);
 
-                        List<ObjectAttribute> attributeValues = _session.GetAttributeValue(foundObjects[0], attributes);
+                        List<IObjectAttribute> attributeValues = _session.GetAttributeValue(obj, attributes);
 
                         byte[] ckaIdValue = attributeValues[0].GetValueAsByteArray();
                         byte[] Value = attributeValues[1].GetValueAsByteArray();
 
-                        return FindPrivateKey(Value);
+                        return FindPrivateKey(ckaIdValue);
 
                     }
 
@@ -132,20 +132,20 @@ namespace CAdESSigner
         {
             if (_disposed) throw new ObjectDisposedException(GetType().FullName);
 
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objectAttributes = new List<ObjectAttribute>();
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
+                List<IObjectAttribute> objectAttributes = new List<IObjectAttribute>();
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_CERTIFICATE));
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CERTIFICATE_TYPE, CKC.CKC_X_509));
 
-                List<ObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
+                List<IObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
 
-                foreach (ObjectHandle obj in foundObjects)
+                foreach (IObjectHandle obj in foundObjects)
                 {
-                    ObjectAttribute attr = session.GetAttributeValue(obj, (new List<CKA>(new CKA[] {
+                    IObjectAttribute attr = session.GetAttributeValue(obj, (new List<CKA>(new CKA[] {
                     CKA.CKA_ID,
                     CKA.CKA_VALUE
-                         })))[0];
+                         })))[1];
 
                     byte[] x509byte = attr.GetValueAsByteArray();
 
@@ -157,7 +157,7 @@ namespace CAdESSigner
                         attributes.Add(CKA.CKA_ID);
                         attributes.Add(CKA.CKA_VALUE);
 
-                        List<ObjectAttribute> attributeValues = _session.GetAttributeValue(foundObjects[0], attributes);
+                        List<IObjectAttribute> attributeValues = _session.GetAttributeValue(foundObjects[0], attributes);
 
                         return true;
 
@@ -192,11 +192,11 @@ namespace CAdESSigner
 
             byte[] s = null;
 
-            ObjectHandle privateKey1 = GetPrivateKey(signerCertificateCopy.Thumbprint);
+            IObjectHandle privateKey1 = GetPrivateKey(signerCertificateCopy.Thumbprint);
 
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                using (Mechanism mechanism = new Mechanism(CKM.CKM_RSA_PKCS))
+                using (IMechanism mechanism = session.Factories.MechanismFactory.Create(CKM.CKM_RSA_PKCS))
                 {
                     s = session.Sign(mechanism, privateKey1, digestInfo);
                 }
@@ -272,21 +272,21 @@ namespace CAdESSigner
         /// </summary>
         /// <param name="ckaId">CKA_ID of private key</param>
         /// <returns>Handle of the private key</returns>
-        private ObjectHandle FindPrivateKey(byte[] ckaId)
+        private IObjectHandle FindPrivateKey(byte[] ckaId)
         {
             if (_disposed) throw new ObjectDisposedException(GetType().FullName);
 
             if (ckaId == null)
                 throw new ArgumentException("Private key label and/or id has to be specified");
 
-            using (Session session = _slot.OpenSession(SessionType.ReadOnly))
+            using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
-                List<ObjectAttribute> objectAttributes = new List<ObjectAttribute>();
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_CLASS, CKO.CKO_PRIVATE_KEY));
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_KEY_TYPE, CKK.CKK_RSA));
-                objectAttributes.Add(new ObjectAttribute(CKA.CKA_ID, ckaId));
+                List<IObjectAttribute> objectAttributes = new List<IObjectAttribute>();
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_CLASS, CKO.CKO_PRIVATE_KEY));
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_KEY_TYPE, CKK.CKK_RSA));
+                objectAttributes.Add(_session.Factories.ObjectAttributeFactory.Create(CKA.CKA_ID, ckaId));
 
-                List<ObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
+                List<IObjectHandle> foundObjects = _session.FindAllObjects(objectAttributes);
 
                 if (foundObjects.Count < 1)
                     throw new ObjectNotFoundException(string.Format("Private key with id \"{0}\"  was not found", ConvertUtils.BytesToHexString(ckaId)));
@@ -352,7 +352,7 @@ namespace CAdESSigner
         private static byte[] CreateDigestInfo(byte[] hash, string hashOid)
         {
             DerObjectIdentifier hashIdentifier = new DerObjectIdentifier(hashOid);
-            AlgorithmIdentifier hashAlgorithmIdentifier = new AlgorithmIdentifier(hashIdentifier, null);
+            AlgorithmIdentifier hashAlgorithmIdentifier = new AlgorithmIdentifier(hashIdentifier, DerNull.Instance);
             DigestInfo digestInfo = new DigestInfo(hashAlgorithmIdentifier, hash);
 
             return digestInfo.GetDerEncoded();

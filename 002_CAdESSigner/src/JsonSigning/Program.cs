@@ -121,7 +121,7 @@ namespace JsonSigning
                     {
                         path = savedPath;
                     }
-                    File.WriteAllText(Path.Combine(path, Path.GetFileNameWithoutExtension(filePath) + "signed.json"), signed);
+                    File.WriteAllText(Path.Combine(path, Path.GetFileNameWithoutExtension(filePath) + "Signed.json"), signed);
                 }else
                 {
                     Console.WriteLine("90: sign failed");

@@ -19,18 +19,19 @@ namespace WebApplication1.Cms
         {
             if (String.IsNullOrEmpty(libraryPath)) throw new ArgumentNullException("libraryPath");
             if (pin == null) throw new ArgumentNullException("pin");
-            Pkcs11 pkcs11 = null;
+            IPkcs11Library pkcs11 = null;
             try
             {
-                pkcs11 = new Pkcs11(libraryPath, AppType.MultiThreaded);
-                List<Slot> slots = pkcs11.GetSlotList(SlotsType.WithOrWithoutTokenPresent);
-                foreach (Slot slot in slots)
+                Pkcs11InteropFactories factories = new Pkcs11InteropFactories();
+                pkcs11 = factories.Pkcs11LibraryFactory.LoadPkcs11Library(factories, libraryPath, AppType.MultiThreaded);
+                List<ISlot> slots = pkcs11.GetSlotList(SlotsType.WithOrWithoutTokenPresent);
+                foreach (ISlot slot in slots)
                 {
-                    SlotInfo slotInfo = slot.GetSlotInfo();
+                    ISlotInfo slotInfo = slot.GetSlotInfo();
                     if (slotInfo.SlotFlags.TokenPresent)
                     {
 
-                        Session session = null;
+                        ISession session = null;
                         try
                         {
                             session = slot.OpenSession(SessionType.ReadOnly);
