@@ -1016,7 +1016,7 @@ Public Class frmMain
                     client.DeleteMessage(count2)
 
                     rs.Update()
-                    rs.Save(Environment.CurrentDirectory & "\Obvora.fbt", PersistFormatEnum.adPersistXML)
+                    rs.Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
                     rs.Close()
 
 
@@ -1059,6 +1059,7 @@ err:
                 Dim SignedFolder As String = mFolder & "Signed\"
 
                 Dim files As New List(Of String)
+                If Not File.Exists(Environment.CurrentDirectory & "\ObvoRa.fbt") Then VirtualDB().Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
 
                 files = getSignedFileList(mFolder)
 
@@ -1115,7 +1116,7 @@ err:
                         File.Delete(files(f))
                     End If
                     rs.Update()
-                    rs.Save(Environment.CurrentDirectory & "\Obvora.fbt", PersistFormatEnum.adPersistXML)
+                    rs.Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
                     rs.Close()
 
                 Next
@@ -1759,7 +1760,7 @@ err:
             p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
             p.StartInfo.FileName = Environment.CurrentDirectory & "\digisign\digisign.exe"
 
-            p.StartInfo.Arguments = Trim("""" & srcFile & """") & Space(1) & mPin & Space(1) & "PK:" & Trim(lblKey.Text) & Space(1) & """" & mSignedFolder & """"
+            p.StartInfo.Arguments = Trim("""" & srcFile & """") & Space(1) & mPin & Space(1) & "PK:" & Trim(lblKey.Text) & Space(1) & """" & mSignedFolder.TrimEnd("\"c) & """"
 
             p.StartInfo.UseShellExecute = False
             p.StartInfo.RedirectStandardOutput = True
@@ -1786,9 +1787,9 @@ err:
             If mPin <> "" And srcFile <> "" Then
                 Dim p As New Process
                 p.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                p.StartInfo.FileName = Environment.CurrentDirectory & "\digiSign\digisignXML.exe"
+                p.StartInfo.FileName = Environment.CurrentDirectory & "\digisign\digisignXML.exe"
 
-                p.StartInfo.Arguments = Trim("""" & srcFile & """") & Space(1) & mPin & Space(1) & "PK:" & Trim(lblKey.Text) & Space(1) & """" & mSignedFolder & """"
+                p.StartInfo.Arguments = Trim("""" & srcFile & """") & Space(1) & mPin & Space(1) & "PK:" & Trim(lblKey.Text) & Space(1) & """" & mSignedFolder.TrimEnd("\"c) & """"
 
                 p.StartInfo.UseShellExecute = False
                 p.StartInfo.RedirectStandardOutput = True
