@@ -4,6 +4,18 @@ set -uo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 dotnet build Signer.slnx -v q -nologo || exit 1
+
+# The services of the GalmeTix tests: a display, the token, the certificate store, the mail servers.
+svc=$PWD/build/test-services
+[ -d "$svc/mail" ] && stubs/mail-servers.sh "$svc/mail" stop
+rm -rf "$svc" && mkdir -p "$svc"
+Xvfb :91 -screen 0 1280x1024x24 >/dev/null 2>&1 & xvfb=$!
+export DISPLAY=:91
+trap 'stubs/mail-servers.sh "$svc/mail" stop; kill $xvfb' EXIT
+scripts/make-token.sh "$svc/token" 1234 >/dev/null || exit 1
+export SOFTHSM2_CONF=$svc/token/softhsm2.conf XDG_CONFIG_HOME=$svc/config
+scripts/make-cert.sh "$svc/cert" >/dev/null || exit 1
+stubs/mail-servers.sh "$svc/mail" signer@localhost secret || exit 1
 log=$(mktemp)
 dotnet test Signer.slnx --no-build -nologo 2>&1 | tee "$log"
 status=${PIPESTATUS[0]}
