@@ -7,7 +7,9 @@
 set -euo pipefail
 dir=$(mkdir -p "$1" && cd "$1" && pwd)
 if [ "${2:-}" = stop ]; then
-  kill "$(cat "$dir/run/master.pid")" "$(cat "$dir/smtp.pid")" 2>/dev/null || true
+  for pid in $(cat "$dir/run/master.pid" "$dir/smtp.pid" 2>/dev/null); do
+    kill "$pid" && while kill -0 "$pid" 2>/dev/null; do sleep 0.1; done
+  done
   exit 0
 fi
 user=$2; password=$3; pop=${4:-11110}; smtp=${5:-12525}
