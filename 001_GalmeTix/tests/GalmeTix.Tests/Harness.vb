@@ -8,6 +8,7 @@ Imports System.Threading
 Module Harness
     Public ReadOnly Root As String = FindRoot()
     Public ReadOnly Services As String = Path.Combine(Root, "build", "test-services")
+    Public ReadOnly ProgramFolder As String = Path.Combine(Root, "001_GalmeTix", "src", "bin", "Debug", "net48")
     Public Const Pin As String = "1234"
     Public Const Key As String = "1234567890123456789"
 
@@ -23,8 +24,7 @@ Module Harness
     Public Function NewAppFolder() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "galmetix-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
-        Dim signers As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "src", "bin", "Debug", "net48", "digisign")
-        Process.Start("cp", "-r """ & signers & """ """ & dir & "/digisign""").WaitForExit()
+        Process.Start("cp", "-r """ & Path.Combine(ProgramFolder, "digisign") & """ """ & dir & "/digisign""").WaitForExit()
         Environment.CurrentDirectory = dir
         ' as the README's start command: the signers, started by a path with backslashes, find their libraries
         Environment.SetEnvironmentVariable("MONO_PATH", Path.Combine(dir, "digisign"))
