@@ -61,6 +61,7 @@ namespace iTextSharp.text.pdf
         internal PdfSignatureAppearance(L.PdfSignatureAppearance inner)
         {
             Inner = inner;
+            Inner.Acro6Layers = true; // as in iTextSharp 5: no layers for the validity mark
         }
 
         public string Reason { get { return Inner.Reason; } set { Inner.Reason = value; } }
