@@ -25,7 +25,6 @@ ssl = no
 first_valid_uid = $(id -u mail)
 disable_plaintext_auth = no
 login_trusted_networks = 127.0.0.0/8
-auth_failure_delay = 0
 auth_mechanisms = plain login
 mail_location = maildir:~/Maildir
 pop3_uidl_format = %08Xu%08Xv
