@@ -45,7 +45,6 @@ namespace DigisignXML
 
                 var document = new XmlDocument { PreserveWhitespace = true };
                 document.Load(filePath);
-                if (document.DocumentElement == null) { Console.WriteLine("92: File content is null"); return; }
                 if (document.GetElementsByTagName("Signature", SignedXml.XmlDsigNamespaceUrl).Count > 0) { Console.WriteLine("91: Input file is already signed"); return; }
 
                 var certificate = new X509Certificate2(token.GetSigningCertificate());
