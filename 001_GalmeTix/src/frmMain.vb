@@ -504,7 +504,7 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
-        If Not disposing Then Return
+        If Not disposing AndAlso Not IsDisposed Then Return
 
         If BackgroundWorker1.IsBusy Then
             BackgroundWorker1.CancelAsync()
@@ -731,7 +731,7 @@ Public Class frmMain
                             If isLog Then
                                 WriteLog("Mode : Folder", "")
                             End If
-                            SetLabelText_ThreadSafe(lblProcess, "Reading Folder of " & ReadFIni("SETTINGS", "Folder", ""))
+                            SetLabelText_ThreadSafe(lblProcess, "Reading Folder of " & ReadIni(secName(i), "Folder", ""))
                             ReadFolder(secName(i))
                         End If
 
