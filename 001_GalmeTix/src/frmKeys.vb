@@ -2,7 +2,7 @@ Public Class frmKeys
     Public VolSerialNo As String = ""
     Private Sub frmKeys_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.Escape Then
-            Me.Dispose()
+            Me.Close()
         Else
             ' The caption doubles as the save flag; KeyPreview sends every key here first, so any
             ' key except Escape arms a save.
@@ -61,7 +61,7 @@ Public Class frmKeys
             End If
             btnSave.Text = "&OK"
         Else
-            Me.Dispose()
+            Me.Close()
         End If
     End Sub
 End Class
