@@ -146,11 +146,14 @@ Public Class SigningTests
                   Dim main As frmMain = StartMain()
                   Assert.Equal("Folder Mode", main.lblMode.Text)
                   main.lblKey.Text = Key
+                  Dim status As New List(Of String)
+                  AddHandler main.lblProcess.TextChanged, Sub() status.Add(main.lblProcess.Text)
                   Directory.CreateDirectory(folder)
                   MakePdf(folder & "aSigned.pdf")
                   File.WriteAllText(folder & "bSigned.json", "{""b"":2}")
                   File.WriteAllText(folder & "cSigned.xml", "<c/>")
                   Assert.True(Pump(Function() Directory.GetFiles(folder).Length = 0 AndAlso Count(Path.Combine(dir, "ObvoRa.fbt")) = expectedRecords, 60), main.lblProcess.Text)
+                  Assert.Contains("Reading Folder of " & folder, status)
                   StopMain(main)
               End Sub)
     End Sub

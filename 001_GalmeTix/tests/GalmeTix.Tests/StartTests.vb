@@ -99,6 +99,7 @@ Public Class StartTests
                                 dialog.btnSave.PerformClick()
                                 dialog.btnSave.PerformClick()
                             End Sub)
+                  Assert.True(main.Enabled)
                   StopMain(main)
               End Sub)
         Assert.Equal("P", Settings("isPDF"))

@@ -88,7 +88,7 @@ Public Class UpdateTests
     Public Sub CheckKey_IsFalseWhenTheLicenceServerRefusesOrIsAway()
         writeFIni("SETTINGS", "Co_Code", Encrypt(Key, UniqueNo))
         Assert.False(checkKey())
-        Assert.Equal(1, Asked("CheckObvoRaKey.asp?Key=" & Key))
+        Assert.True(Pump(Function() Asked("CheckObvoRaKey.asp?Key=" & Key) = 1, 10))
         If Not server.HasExited Then server.Kill()
         server.WaitForExit()
         Assert.False(checkKey())
