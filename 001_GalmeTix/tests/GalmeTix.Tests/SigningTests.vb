@@ -146,8 +146,8 @@ Public Class SigningTests
                   Dim main As frmMain = StartMain()
                   Assert.Equal("Folder Mode", main.lblMode.Text)
                   main.lblKey.Text = Key
-                  Dim status As New List(Of String)
-                  AddHandler main.lblProcess.TextChanged, Sub() status.Add(main.lblProcess.Text)
+                  Dim status As New Concurrent.ConcurrentQueue(Of String) ' the worker may set the label itself
+                  AddHandler main.lblProcess.TextChanged, Sub() status.Enqueue(main.lblProcess.Text)
                   Directory.CreateDirectory(folder)
                   MakePdf(folder & "aSigned.pdf")
                   File.WriteAllText(folder & "bSigned.json", "{""b"":2}")
