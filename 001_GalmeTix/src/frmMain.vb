@@ -611,6 +611,7 @@ Public Class frmMain
     Delegate Sub SetLabelText_Delegate(ByVal Label As Label, ByVal text As String)
     Delegate Sub SetLabelVisible_Delegate(ByVal Label As Label, ByVal Visible As Boolean)
     Delegate Sub SetProgessbarVisible_Delegate(ByVal Progessbar As ProgressBar, ByVal Visible As Boolean)
+    Delegate Sub SetTrayIcon_Delegate(ByVal Icon As Icon, ByVal text As String)
 
     Sub SetLabelText_ThreadSafe(ByVal Label As Label, ByVal text As String)
         If Label.InvokeRequired Then
@@ -636,6 +637,16 @@ Public Class frmMain
             Me.Invoke(d, New Object() {Progessbar, Visible})
         Else
             Progessbar.Visible = Visible
+        End If
+    End Sub
+
+    Sub SetTrayIcon_ThreadSafe(ByVal Icon As Icon, ByVal text As String)
+        If Me.InvokeRequired Then
+            Dim d As New SetTrayIcon_Delegate(AddressOf SetTrayIcon_ThreadSafe)
+            Me.Invoke(d, New Object() {Icon, text})
+        Else
+            NotifyIcon1.Icon = Icon
+            NotifyIcon1.Text = text
         End If
     End Sub
 
@@ -666,13 +677,11 @@ Public Class frmMain
                     If isStoppedReason = "" Then
 
                         SetLabelText_ThreadSafe(lblProcess, "Thank you for giving me some rest. Click Start to wake me.")
-                        NotifyIcon1.Icon = My.Resources.paused
-                        NotifyIcon1.Text = "ObvoRa - Signer: Paused"
+                        SetTrayIcon_ThreadSafe(My.Resources.paused, "ObvoRa - Signer: Paused")
                         Exit Do
                     Else
                         SetLabelText_ThreadSafe(lblProcess, isStoppedReason)
-                        NotifyIcon1.Icon = My.Resources.paused
-                        NotifyIcon1.Text = "ObvoRa - Signer: Paused"
+                        SetTrayIcon_ThreadSafe(My.Resources.paused, "ObvoRa - Signer: Paused")
                         Exit Do
                     End If
 
@@ -690,8 +699,7 @@ Public Class frmMain
                         BackgroundWorker1.CancelAsync()
                         isStopped = True
                         isStoppedReason = "ObvoRa Signer is blocked by the Admin"
-                        NotifyIcon1.Icon = My.Resources._error
-                        NotifyIcon1.Text = "ObvoRa - Signer: Stoped."
+                        SetTrayIcon_ThreadSafe(My.Resources._error, "ObvoRa - Signer: Stoped.")
                     End If
 
                     chkTime = Now
@@ -705,8 +713,7 @@ Public Class frmMain
 
                 End If
 
-                NotifyIcon1.Icon = My.Resources.Working
-                NotifyIcon1.Text = "ObvoRa - Signer: Working"
+                SetTrayIcon_ThreadSafe(My.Resources.Working, "ObvoRa - Signer: Working")
 
                 Dim secName() As String = getSectionName(Environment.CurrentDirectory & "\GalmeTix.ini")
                 If isLog Then
@@ -739,8 +746,7 @@ Public Class frmMain
                 End If
             Else
                 SetLabelText_ThreadSafe(lblProcess, "No Internet Connection")
-                NotifyIcon1.Icon = My.Resources.paused
-                NotifyIcon1.Text = "ObvoRa - Signer: No Internet"
+                SetTrayIcon_ThreadSafe(My.Resources.paused, "ObvoRa - Signer: No Internet")
             End If
         Loop
 
