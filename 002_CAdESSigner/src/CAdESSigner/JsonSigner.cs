@@ -228,7 +228,7 @@ namespace CAdESSigner
             {
 
                 int fisrtheader = data.LastIndexOf("}");
-                finalDigsig = data.Substring(0, fisrtheader) + ",\n" + digsig + certificate + signerVersion + "\n}";
+                finalDigsig = data.Substring(0, fisrtheader) + (data.Substring(0, fisrtheader).TrimEnd().EndsWith("{") ? "\n" : ",\n") + digsig + certificate + signerVersion + "\n}";
             }
             else
             {

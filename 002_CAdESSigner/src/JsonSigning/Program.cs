@@ -52,7 +52,7 @@ namespace JsonSigning
                 }
 
                 // Ktra PK
-                if (credentials.Substring(0, 3) != "PK:")
+                if (!credentials.StartsWith("PK:", StringComparison.Ordinal))
                 {
                     Console.WriteLine("96: Invalid PK Credentials");
                     return;

@@ -72,6 +72,10 @@ namespace WebApplication1.Cms
                     pkcs11 = null;
                 }
             }
+            if (pkcs11 != null)
+            {
+                pkcs11.Dispose();
+            }
             return null;
         }
     }
