@@ -10,6 +10,10 @@ Public Class frmKeys
         End If
     End Sub
 
+    Private Sub chkTypes_CheckedChanged(sender As Object, e As EventArgs) Handles chkPDF.CheckedChanged, chkjSon.CheckedChanged, chkXML.CheckedChanged
+        btnSave.Text = "&Save"
+    End Sub
+
     Private Sub frmKeys_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim dSettings As String
         dSettings = Decrypt(ReadFIni("SETTINGS", "isPDF", ""), UniqueNo)

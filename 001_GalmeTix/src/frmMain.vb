@@ -624,7 +624,7 @@ Public Class frmMain
 
     Sub SetLabelVisible_ThreadSafe(ByVal Label As Label, ByVal Visible As Boolean)
         If Label.InvokeRequired Then
-            Dim d As New SetLabelText_Delegate(AddressOf SetLabelVisible_ThreadSafe)
+            Dim d As New SetLabelVisible_Delegate(AddressOf SetLabelVisible_ThreadSafe)
             Me.Invoke(d, New Object() {Label, Visible})
         Else
             Label.Visible = Visible
@@ -812,6 +812,7 @@ Public Class frmMain
         Catch ex As Exception
             WriteLog(ex.Message, "")
             SetLabelText_ThreadSafe(lblProcess, ex.Message)
+            client.Dispose()
             GoTo err
         End Try
 
@@ -962,7 +963,7 @@ Public Class frmMain
                                     rs.Fields("ResultCode").Value = "2"
                                 End If
                             End If
-                        ElseIf InStr(UCase(fileExt), UCase(Path.GetExtension(att.FileName))) > 0 And isXML = "Y" Then
+                        ElseIf Array.IndexOf(Split(UCase(fileExt), "|"), UCase(Path.GetExtension(att.FileName))) > 1 And isXML = "Y" Then
                             SetLabelText_ThreadSafe(lblProcess, "Saving File Name :" & att.FileName)
                             File.WriteAllBytes(mFolder & attName, att.Body)
 
@@ -1067,7 +1068,7 @@ err:
                 Dim files As New List(Of String)
                 If Not File.Exists(Environment.CurrentDirectory & "\ObvoRa.fbt") Then VirtualDB().Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
 
-                files = getSignedFileList(mFolder)
+                files = getSignedFileList(mFolder, "*")
 
                 For f As Integer = 0 To files.Count - 1
                     SetLabelText_ThreadSafe(lblProcess, "Signing File " & files(f).ToString)
@@ -1180,6 +1181,7 @@ err:
             If UCase(Strings.Right(srcFile, 4)) = ".PDF" Then
                 If SignWithThisCert(certificate, srcFile, SignedFolder) Then
                 Else
+                    Return False
                 End If
             End If
             Return True
@@ -1195,10 +1197,11 @@ err:
 
     End Function
     Function SignWithThisCert(cert As X509Certificate2, SourceFile As String, Optional SignedFolder As String = "") As Boolean
+        Dim pdfReader As PdfReader = Nothing
+        Dim fs As FileStream = Nothing
         Try
 
 
-            Dim pdfReader As PdfReader = Nothing
             Dim src As String = SourceFile
             Dim dest As String = ""
 
@@ -1218,12 +1221,12 @@ err:
             Dim bCert2 As New Org.BouncyCastle.X509.X509CertificateParser
             Dim bcCertChain = New Org.BouncyCastle.X509.X509Certificate() {bCert2.ReadCertificate(cert.RawData)}
 
-            Dim externalSignature As New iTextSharp.text.pdf.security.X509Certificate2Signature(cert, "SHA-1")
+            Dim externalSignature As New iTextSharp.text.pdf.security.X509Certificate2Signature(cert, "SHA-256")
 
             pdfReader = New PdfReader(src)
 
             ' Create the output stream.
-            Dim fs As New FileStream(dest, FileMode.Create) ' open for Writing/Create
+            fs = New FileStream(dest, FileMode.Create) ' open for Writing/Create
 
             Dim stamper As PdfStamper = PdfStamper.CreateSignature(pdfReader, fs, vbNullChar)
             Dim appearance As PdfSignatureAppearance = stamper.SignatureAppearance
@@ -1254,6 +1257,8 @@ err:
             Return True
 
         Catch ex As Exception
+            If fs IsNot Nothing Then fs.Close()
+            If pdfReader IsNot Nothing Then pdfReader.Close()
             If isLog Then
                 WriteLog(ex.ToString, "")
             End If
@@ -1272,9 +1277,9 @@ err:
         Return sPin
     End Function
     Function sendEmail(smtpServer As String, smtpPort As String, smtpUser As String, smtpPwd As String, isSSL As Boolean, toEmail As String, FolderName As String, msgSubject As String) As Boolean
+        Dim m As MailMessage = New MailMessage()
         Try
 
-            Dim m As MailMessage = New MailMessage()
             m.IsBodyHtml = True
 
             If msgSubject <> "" Then m.Subject = "Re:" & msgSubject Else m.Subject = "Your files successfully signed"
@@ -1314,6 +1319,7 @@ err:
             m.Dispose()
             Return True
         Catch ex As Exception
+            m.Dispose()
             If isLog Then
                 WriteLog(ex.ToString, "")
             End If
@@ -1322,11 +1328,11 @@ err:
             Return False
         End Try
     End Function
-    Function getSignedFileList(FolderName As String) As List(Of String)
+    Function getSignedFileList(FolderName As String, Optional Pattern As String = "*Signed") As List(Of String)
         Dim SignedFiles As New List(Of String)
         Dim Filters() As String = Split(fileExt, "|")
         For i As Integer = 0 To Filters.Count - 1
-            SignedFiles.AddRange(Directory.GetFiles(FolderName, "*Signed" & Filters(i)).ToList())
+            SignedFiles.AddRange(Directory.GetFiles(FolderName, Pattern & Filters(i)).ToList())
 
         Next
         Return SignedFiles
@@ -1542,7 +1548,7 @@ err:
     Public Sub DownloadComplete(cancelled As Boolean)
 
         ProgressBar1.Value = 0
-        If File.Exists(Environment.CurrentDirectory & "\" & FName) Then
+        If File.Exists(Environment.CurrentDirectory & "\" & CurFileName) Then
             Dim NewFileInfo As New FileInfo(Environment.CurrentDirectory & "\" & CurFileName)
             Dim NewFilesize As Long = NewFileInfo.Length
 
@@ -1776,7 +1782,7 @@ err:
             Dim output As String = p.StandardOutput.ReadToEnd()
 
             p.WaitForExit()
-            If output.Substring(0, 2) = "00" Then
+            If Strings.Left(output, 2) = "00" Then
                 Return True
             Else
                 WriteLog(output, "")
@@ -1805,7 +1811,7 @@ err:
                 Dim output As String = p.StandardOutput.ReadToEnd()
 
                 p.WaitForExit()
-                If output.Substring(0, 2) = "00" Then
+                If Strings.Left(output, 2) = "00" Then
                     Return True
                 Else
                     WriteLog(output, "")

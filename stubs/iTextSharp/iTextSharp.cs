@@ -34,6 +34,11 @@ namespace iTextSharp.text.pdf
         {
             Inner = new L.PdfReader(filename);
         }
+
+        public void Close()
+        {
+            Inner.Close();
+        }
     }
 
     public class PdfStamper

@@ -78,6 +78,11 @@ Public Class EmailModeTests
         Assert.DoesNotContain("Signed.pdf", reply)
     End Sub
 
+    ' The established connections to the POP3 server's port, 11110.
+    Private Shared Function OpenPopConnections() As Integer
+        Return {"/proc/net/tcp", "/proc/net/tcp6"}.SelectMany(Function(table) File.ReadAllLines(table)).Select(Function(line) line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)).Count(Function(columns) columns(2).EndsWith(":2B66") AndAlso columns(3) = "01")
+    End Function
+
     <Fact>
     Public Sub Email_ShowsAFailedLoginAndGoesOn()
         WriteSection("CO1", New Dictionary(Of String, String) From {{"Password", Encrypt("wrong", passphase)}})
@@ -86,7 +91,8 @@ Public Class EmailModeTests
                       Dim shown As New List(Of String)
                       AddHandler main.lblProcess.TextChanged, Sub() shown.Add(main.lblProcess.Text)
                       Deliver("admin@mail.example", "Order 10", Attached("b.json"))
-                      Assert.True(Pump(Function() shown.Contains("Authentication failed."), 60), main.lblProcess.Text)
+                      Assert.True(Pump(Function() shown.Where(Function(text) text = "Authentication failed.").Count() >= 2, 60), main.lblProcess.Text)
+                      Assert.True(OpenPopConnections() <= 1) ' each failed login closes its connection
                       Assert.True(main.BackgroundWorker1.IsBusy)
                       Assert.Equal(1, MailboxCount())
                   End Sub)

@@ -33,6 +33,7 @@ Public Class SigningTests
                       Assert.Equal({"File Successfully signed"}, Answering(Sub() main.btnTest.PerformClick()))
                       Dim report As String = PdfSig(Path.Combine(dir, "testdocSigned.pdf"))
                       Assert.Contains("Signature is Valid", report)
+                      Assert.Contains("Signing Hash Algorithm: SHA-256", report)
                       Assert.Contains(cert.GetNameInfo(X509NameType.SimpleName, False), report)
                   Next
                   StopMain(main)
@@ -48,7 +49,7 @@ Public Class SigningTests
         RunUi(Sub()
                   Dim main As frmMain = StartMain()
                   FillKey(main, "Thumpprint", New String("0"c, 40))
-                  Assert.Contains("Certificate Not Found!", Answering(Sub() main.btnTest.PerformClick()))
+                  Assert.Equal({"Certificate Not Found!"}, Answering(Sub() main.btnTest.PerformClick()))
                   StopMain(main)
               End Sub)
         Assert.False(File.Exists(Path.Combine(dir, "testdocSigned.pdf")))
@@ -103,6 +104,15 @@ Public Class SigningTests
     End Sub
 
     <Fact>
+    Public Sub TestJson_FailsWhenTheSignerEndsWithoutAnswer()
+        EnableTypes(False, True, False)
+        File.WriteAllText(Path.Combine(dir, "testDoc.json"), "{""doc"":1}")
+        File.Delete(Path.Combine(dir, "digisign", "CAdESSigner.dll")) ' digisign.exe then stops before it prints a line
+        Assert.Empty(ClickTest(Function(main) main.btnTestjSon))
+        Assert.False(File.Exists(Path.Combine(dir, "testDocSigned.json")))
+    End Sub
+
+    <Fact>
     Public Sub TestXml_SignsTestDocThroughDigisignXml()
         EnableTypes(False, False, True)
         File.WriteAllText(Path.Combine(dir, "testDoc.xml"), "<doc><id>1</id></doc>")
@@ -149,9 +159,9 @@ Public Class SigningTests
                   Dim status As New Concurrent.ConcurrentQueue(Of String) ' the worker may set the label itself
                   AddHandler main.lblProcess.TextChanged, Sub() status.Enqueue(main.lblProcess.Text)
                   Directory.CreateDirectory(folder)
-                  MakePdf(folder & "aSigned.pdf")
-                  File.WriteAllText(folder & "bSigned.json", "{""b"":2}")
-                  File.WriteAllText(folder & "cSigned.xml", "<c/>")
+                  MakePdf(folder & "a.pdf")
+                  File.WriteAllText(folder & "b.json", "{""b"":2}")
+                  File.WriteAllText(folder & "c.xml", "<c/>")
                   Assert.True(Pump(Function() Directory.GetFiles(folder).Length = 0 AndAlso Count(Path.Combine(dir, "ObvoRa.fbt")) = expectedRecords, 60), main.lblProcess.Text)
                   Assert.Contains("Reading Folder of " & folder, status)
                   StopMain(main)
@@ -188,16 +198,16 @@ Public Class SigningTests
     Public Sub FolderMode_SignsEachFileIntoTheSignedFolder()
         RunFolderMode(Pin, 3)
         Dim signed As String = Path.Combine(dir, "in", "Signed")
-        Assert.Contains("Signature is Valid", PdfSig(Path.Combine(signed, "aSignedSigned.pdf")))
-        Assert.Contains("""startSignature""", File.ReadAllText(Path.Combine(signed, "bSignedSigned.json")))
-        Assert.Contains("<Signature", File.ReadAllText(Path.Combine(signed, "cSignedSigned.xml")))
-        Assert.Equal(New Dictionary(Of String, String) From {{"aSigned.pdf", "0"}, {"bSigned.json", "0"}, {"cSigned.xml", "0"}}, Results())
+        Assert.Contains("Signature is Valid", PdfSig(Path.Combine(signed, "aSigned.pdf")))
+        Assert.Contains("""startSignature""", File.ReadAllText(Path.Combine(signed, "bSigned.json")))
+        Assert.Contains("<Signature", File.ReadAllText(Path.Combine(signed, "cSigned.xml")))
+        Assert.Equal(New Dictionary(Of String, String) From {{"a.pdf", "0"}, {"b.json", "0"}, {"c.xml", "0"}}, Results())
     End Sub
 
     <Fact>
     Public Sub FolderMode_RecordsAFailureWithAWrongPin()
         RunFolderMode("0000", 3)
-        Assert.False(File.Exists(Path.Combine(dir, "in", "Signed", "bSignedSigned.json")))
-        Assert.Equal("2", Results()("bSigned.json"))
+        Assert.False(File.Exists(Path.Combine(dir, "in", "Signed", "bSigned.json")))
+        Assert.Equal("2", Results()("b.json"))
     End Sub
 End Class

@@ -110,8 +110,16 @@ Public Class StartTests
                   Assert.True(main.btnTest.Enabled)
                   Assert.True(main.btnTestjSon.Enabled)
                   Assert.False(main.btnTestXML.Enabled)
+                  Answering(Sub() Press(main, Keys.Control Or Keys.K),
+                            Sub(form)
+                                Dim dialog As frmKeys = form
+                                dialog.chkjSon.Checked = False ' with the mouse: no key pressed
+                                dialog.btnSave.PerformClick()
+                                dialog.btnSave.PerformClick()
+                            End Sub)
                   StopMain(main)
               End Sub)
+        Assert.Equal("N", Settings("isJson"))
     End Sub
 
     <Fact>
