@@ -118,7 +118,6 @@ namespace CAdESSigner
                         List<IObjectAttribute> attributeValues = _session.GetAttributeValue(obj, attributes);
 
                         byte[] ckaIdValue = attributeValues[0].GetValueAsByteArray();
-                        byte[] Value = attributeValues[1].GetValueAsByteArray();
 
                         return FindPrivateKey(ckaIdValue);
 
@@ -185,20 +184,20 @@ namespace CAdESSigner
 
             byte[] hashbyte = ComputeDigest(GetHashGenerator(HashAlgorithm.SHA256), Encoding.UTF8.GetBytes(data));
 
-            byte[] contentHashcenter = ComputeDigest(hashFunction, hashbyte);
+            byte[] contentHash = ComputeDigest(hashFunction, hashbyte);
             string hashAlgorithmOid = GetHashOid(HashAlgorithm.SHA1);
 
-            byte[] digestInfo = CreateDigestInfo(contentHashcenter, hashAlgorithmOid);
+            byte[] digestInfo = CreateDigestInfo(contentHash, hashAlgorithmOid);
 
             byte[] s = null;
 
-            IObjectHandle privateKey1 = GetPrivateKey(signerCertificateCopy.Thumbprint);
+            IObjectHandle privateKey = GetPrivateKey(signerCertificateCopy.Thumbprint);
 
             using (ISession session = _slot.OpenSession(SessionType.ReadOnly))
             {
                 using (IMechanism mechanism = session.Factories.MechanismFactory.Create(CKM.CKM_RSA_PKCS))
                 {
-                    s = session.Sign(mechanism, privateKey1, digestInfo);
+                    s = session.Sign(mechanism, privateKey, digestInfo);
                 }
             }
             if (s == null)
@@ -207,7 +206,7 @@ namespace CAdESSigner
                 return null;
             }
 
-            bool res = CheckHashSignature(s, signerCertificateCopy, contentHashcenter);
+            bool res = CheckHashSignature(s, signerCertificateCopy, contentHash);
 
             if (!res)
             {
@@ -227,8 +226,8 @@ namespace CAdESSigner
             if (data.Contains("}"))
             {
 
-                int fisrtheader = data.LastIndexOf("}");
-                finalDigsig = data.Substring(0, fisrtheader) + (data.Substring(0, fisrtheader).TrimEnd().EndsWith("{") ? "\n" : ",\n") + digsig + certificate + signerVersion + "\n}";
+                int lastBrace = data.LastIndexOf("}");
+                finalDigsig = data.Substring(0, lastBrace) + (data.Substring(0, lastBrace).TrimEnd().EndsWith("{") ? "\n" : ",\n") + digsig + certificate + signerVersion + "\n}";
             }
             else
             {

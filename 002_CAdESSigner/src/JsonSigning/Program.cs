@@ -100,7 +100,7 @@ namespace JsonSigning
                 // Trim dữ liệu đầu vào
                 data = data.Trim();
 
-               if (IsInputFilefilesigned(data))
+               if (IsInputFileSigned(data))
                 {
                     Console.WriteLine("91: Input file is already signed");
                     return;
@@ -133,7 +133,7 @@ namespace JsonSigning
             }
         }
 
-        public static bool IsInputFilefilesigned(string data)
+        public static bool IsInputFileSigned(string data)
         {
             return data.Contains("startSignature") || data.Contains("startCertificate");
         }
