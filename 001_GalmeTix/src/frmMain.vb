@@ -820,11 +820,11 @@ Public Class frmMain
         If count > 0 Then
             SetLabelText_ThreadSafe(lblProcess, "Reading " & count & " emails")
 
-            For count2 As Long = count To 1 Step -1
+            For msgNumber As Long = count To 1 Step -1
                 mError = ""
-                SetLabelText_ThreadSafe(lblProcess, "Number of emails pending : " & count2)
+                SetLabelText_ThreadSafe(lblProcess, "Number of emails pending : " & msgNumber)
 
-                Dim eMailId = client.GetMessageHeaders(count2).From.Address
+                Dim eMailId = client.GetMessageHeaders(msgNumber).From.Address
 
 
                 If File.Exists(Environment.CurrentDirectory & "\ObvoRaEmails.xml") Then
@@ -833,7 +833,7 @@ Public Class frmMain
                     End If
                     rsEmails.Filter = "eMail='" & Replace(eMailId, "'", "''") & "' and isActive='Y'"
                     If rsEmails.EOF Then
-                        client.DeleteMessage(count2)
+                        client.DeleteMessage(msgNumber)
                         sendEmailtoMonitor(SecName, SMTPServer, SendingPort, eMail, Pwd, isSMTPSSL, eMailId, "Email id " & eMailId & " is rejected by the recepient")
                         Continue For
                     End If
@@ -843,13 +843,10 @@ Public Class frmMain
 
                 SetLabelText_ThreadSafe(lblProcess, "Reading message from " & eMailId)
 
-                Dim Subject = client.GetMessageHeaders(count2).Subject
-                Dim Mail As OpenPop.Mime.Message = client.GetMessage(count2)
+                Dim Subject = client.GetMessageHeaders(msgNumber).Subject
+                Dim Mail As OpenPop.Mime.Message = client.GetMessage(msgNumber)
                 Dim Attachments As List(Of OpenPop.Mime.MessagePart) = Mail.FindAllAttachments()
-                Dim bmp As ClassAttachment
-
                 Dim mFolder As String = Environment.CurrentDirectory & "\" & Guid.NewGuid.ToString & "\"
-                Dim dtRec = Now
                 If Attachments.Count > 0 Then
                     If isLog Then
                         WriteLog("Attachment count:" & Attachments.Count, "")
@@ -888,14 +885,10 @@ Public Class frmMain
                     End If
                     For Each att In Attachments
 
-                        bmp = New ClassAttachment
-                        bmp.FileName = att.FileName
                         If isLog Then
                             WriteLog("attachment FIle Name :" & att.FileName, "")
                         End If
 
-                        bmp.ContentType = att.ContentType.MediaType
-                        bmp.Content = att.Body
                         If Not Directory.Exists(mFolder) Then
                             Directory.CreateDirectory(mFolder)
                         End If
@@ -992,7 +985,6 @@ Public Class frmMain
                                     SetLabelText_ThreadSafe(lblProcess, "Error signing file " & att.FileName)
                                     rs.Fields("ResultCode").Value = "2"
                                 End If
-                            Else
                             End If
                         End If
                     Next
@@ -1020,7 +1012,7 @@ Public Class frmMain
                         rs.Fields("Error").Value = mError
                     End If
                     SetLabelText_ThreadSafe(lblProcess, "Deleting Message")
-                    client.DeleteMessage(count2)
+                    client.DeleteMessage(msgNumber)
 
                     rs.Update()
                     rs.Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
@@ -1065,13 +1057,12 @@ err:
                 End If
                 Dim SignedFolder As String = mFolder & "Signed\"
 
-                Dim files As New List(Of String)
                 If Not File.Exists(Environment.CurrentDirectory & "\ObvoRa.fbt") Then VirtualDB().Save(Environment.CurrentDirectory & "\ObvoRa.fbt", PersistFormatEnum.adPersistXML)
 
-                files = getSignedFileList(mFolder, "*")
+                Dim files As List(Of String) = getSignedFileList(mFolder, "*")
 
                 For f As Integer = 0 To files.Count - 1
-                    SetLabelText_ThreadSafe(lblProcess, "Signing File " & files(f).ToString)
+                    SetLabelText_ThreadSafe(lblProcess, "Signing File " & files(f))
                     Dim rs As New Recordset
                     rs.Open(Environment.CurrentDirectory & "\ObvoRa.fbt", "Provider=MSPersist;", CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockBatchOptimistic)
 
@@ -1080,8 +1071,8 @@ err:
                     rs.Fields("eMail").Value = mFolder
                     rs.Fields("Received").Value = Now
                     rs.Fields("FolderName").Value = SignedFolder
-                    rs.Fields("RCVFileNames").Value = Path.GetFileName(files(f).ToString)
-                    If Path.GetExtension(files(f).ToString) = ".pdf" Then
+                    rs.Fields("RCVFileNames").Value = Path.GetFileName(files(f))
+                    If Path.GetExtension(files(f)) = ".pdf" Then
                         If signFile(mPin, Provider, KeyContainer, keyMode, KeyThump, files(f), SignedFolder) Then
                             rs.Fields("SendFileNames").Value = Path.GetFileNameWithoutExtension(files(f)) & "Signed.pdf"
                             rs.Fields("ResultCode").Value = "0"
@@ -1094,7 +1085,7 @@ err:
                             rs.Fields("Error").Value = mError
                         End If
                         File.Delete(files(f))
-                    ElseIf Path.GetExtension(files(f).ToString) = ".json" Then
+                    ElseIf Path.GetExtension(files(f)) = ".json" Then
                         If SignjSon(mPin, files(f), SignedFolder) Then
                             rs.Fields("SendFileNames").Value = Path.GetFileNameWithoutExtension(files(f)) & "Signed.jSon"
                             rs.Fields("ResultCode").Value = "0"
@@ -1107,7 +1098,7 @@ err:
                             rs.Fields("Error").Value = mError
                         End If
                         File.Delete(files(f))
-                    ElseIf InStr(UCase(fileExt), UCase(Path.GetExtension(files(f).ToString))) > 0 Then
+                    ElseIf InStr(UCase(fileExt), UCase(Path.GetExtension(files(f)))) > 0 Then
                         If SignXML(mPin, files(f), SignedFolder) Then
                             Dim fExt As String = Path.GetExtension(files(f))
                             rs.Fields("SendFileNames").Value = Path.GetFileNameWithoutExtension(files(f)) & "Signed" & fExt
@@ -1176,13 +1167,8 @@ err:
 
             End If
 
-            Dim i As Integer = 0
-            i = i + 1
             If UCase(Strings.Right(srcFile, 4)) = ".PDF" Then
-                If SignWithThisCert(certificate, srcFile, SignedFolder) Then
-                Else
-                    Return False
-                End If
+                If Not SignWithThisCert(certificate, srcFile, SignedFolder) Then Return False
             End If
             Return True
         Catch ex As Exception
@@ -1202,15 +1188,11 @@ err:
         Try
 
 
-            Dim src As String = SourceFile
             Dim dest As String = ""
 
             If SignedFolder <> "" Then
 
-                Dim ff As String = Path.GetFileName(SourceFile)
-
-
-                Dim Sname As String = Path.GetFileNameWithoutExtension(ff)
+                Dim Sname As String = Path.GetFileNameWithoutExtension(SourceFile)
                 dest = SignedFolder & Sname & "Signed.pdf"
 
             Else
@@ -1218,12 +1200,12 @@ err:
             End If
             If File.Exists(dest) Then File.Delete(dest)
 
-            Dim bCert2 As New Org.BouncyCastle.X509.X509CertificateParser
-            Dim bcCertChain = New Org.BouncyCastle.X509.X509Certificate() {bCert2.ReadCertificate(cert.RawData)}
+            Dim certParser As New Org.BouncyCastle.X509.X509CertificateParser
+            Dim bcCertChain = New Org.BouncyCastle.X509.X509Certificate() {certParser.ReadCertificate(cert.RawData)}
 
             Dim externalSignature As New iTextSharp.text.pdf.security.X509Certificate2Signature(cert, "SHA-256")
 
-            pdfReader = New PdfReader(src)
+            pdfReader = New PdfReader(SourceFile)
 
             ' Create the output stream.
             fs = New FileStream(dest, FileMode.Create) ' open for Writing/Create
@@ -1289,15 +1271,13 @@ err:
             mBody = "<font style=""font-family: 'Trebuchet MS'; font-size: small"">" & "Hi," & "</font><p align=""Justify"">"
             mBody = mBody & "<font style=""font-family: 'Trebuchet MS'; font-size: small"">" & "Following Files signed successfully using ObvoRa-Signer tool" & "</font><p align=""Justify"">"
 
-            Dim SignedFiles As New List(Of String)
-
-            SignedFiles = getSignedFileList(FolderName)
+            Dim SignedFiles As List(Of String) = getSignedFileList(FolderName)
 
             mBody = mBody & "<blockquote>"
 
             For f As Integer = 0 To SignedFiles.Count - 1
-                m.Attachments.Add(New System.Net.Mail.Attachment(SignedFiles(f).ToString))
-                mBody = mBody & "<font style=""font-family: 'Trebuchet MS'; font-size: small"">" & Path.GetFileName(SignedFiles(f).ToString) & "</font>" & "<br />"
+                m.Attachments.Add(New System.Net.Mail.Attachment(SignedFiles(f)))
+                mBody = mBody & "<font style=""font-family: 'Trebuchet MS'; font-size: small"">" & Path.GetFileName(SignedFiles(f)) & "</font>" & "<br />"
             Next
 
 
@@ -1408,15 +1388,11 @@ err:
 
             sb.Append(vbCrLf)
         Next
-        Dim str As String = ""
-        Dim FullPath As String
+        Dim FullPath As String = Environment.CurrentDirectory & "\Temp\"
 
-        str = Environment.CurrentDirectory & "\Temp\"
-
-        If Not Directory.Exists(str) Then
-            Directory.CreateDirectory(str)
+        If Not Directory.Exists(FullPath) Then
+            Directory.CreateDirectory(FullPath)
         End If
-        FullPath = str
         writeFile(sb.ToString, FullPath & "data.csv")
         System.Diagnostics.Process.Start(FullPath & "data.csv")
 
@@ -1661,8 +1637,7 @@ err:
 
     Function generateEmaiList() As String
         If Not File.Exists(Environment.CurrentDirectory & "\ObvoRaEmails.xml") Then
-            Dim rs As New ADODB.Recordset
-            rs = VirtualDBforEmails()
+            Dim rs As ADODB.Recordset = VirtualDBforEmails()
 
             rs.AddNew()
             rs.Fields(0).Value = "admin@mail.example"
@@ -1736,7 +1711,6 @@ err:
         Dim certStore As New X509Store(StoreLocation.CurrentUser)
         certStore.Open(OpenFlags.ReadOnly)
 
-        Dim pdfProvider As RSACryptoServiceProvider = Nothing
         Dim certificate As X509Certificate2 = Nothing
 
 
