@@ -1,4 +1,4 @@
-' G3 email mode against the POP3 and SMTP servers on 127.0.0.1, G6 start and stop.
+' Email mode against the POP3 and SMTP servers on 127.0.0.1, start and stop.
 Public Class EmailModeTests
     Private ReadOnly dir As String = NewAppFolder()
 

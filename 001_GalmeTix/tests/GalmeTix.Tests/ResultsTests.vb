@@ -1,4 +1,4 @@
-' G5 results and export; the recordsets that hold the results and the allowed senders.
+' Results and export; the recordsets that hold the results and the allowed senders.
 Public Class ResultsTests
     Private Shared Sub AddRecord(rs As ADODB.Recordset, eMail As String, received As DateTime, resultCode As String)
         rs.AddNew()

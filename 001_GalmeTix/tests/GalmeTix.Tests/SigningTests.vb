@@ -1,7 +1,7 @@
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography.Xml
 
-' G7 test PDF, G8 test jSon, G9 test XML, G10 key info, G4 folder mode: on the certificate in the store and the token.
+' Test PDF, test jSon, test XML, key info, folder mode: on the certificate in the store and the token.
 Public Class SigningTests
     Private ReadOnly dir As String = NewAppFolder()
 

@@ -1,4 +1,4 @@
-' G1 start, G2 configure, G11 file types, G14 log, G15 escape.
+' Start, configure, file types, log, escape.
 Public Class StartTests
     <Fact>
     Public Sub FirstStart_OpensTheConfigurationInEmailModeAsTrial()

@@ -1,4 +1,4 @@
-' G12 update, the DLL update of G1, G13's key check: against the update and licence server stand-in.
+' The update, the DLL update at start, the key check: against the update and licence server stand-in.
 Public Class UpdateTests
     Implements IDisposable
 
